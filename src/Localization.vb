@@ -1090,7 +1090,7 @@ Friend Module Localization
         ' exist.
         Try
             If textData Is Nothing = False Then
-                Dim rows As DataRow() = textData.Tables(0).Select("Campo" & EscapeValue(text) & """")
+                Dim rows As DataRow() = textData.Tables(0).Select("Campo='" & EscapeValue(text) & "'")
 
                 ' Only the first matching row is used. A DBNull or empty cell for the current
                 ' language keeps the untranslated code as the result.
