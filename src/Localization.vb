@@ -1074,10 +1074,10 @@ Friend Module Localization
     Private Function Translate(text As String, ByRef languageColumn As String, ParamArray args() As String) As String
         Dim result As String = text
 
-        ' Replacement runs in ascending order over the whole string. With ten or more arguments,
-        ' "[10" has already been changed by the "[1" pass, and an argument that itself contains
-        ' "[2" is changed again by a later pass.
-        For index As Integer = 0 To args.Length - 1
+        ' Replacement runs in descending order over the whole string, so "[10" is filled before
+        ' the "[1" pass can reach it. An argument that itself contains "[1" is changed again by a
+        ' later pass.
+        For index As Integer = args.Length - 1 To 0 Step -1
             ' Placeholders are filled in the code itself before the lookup, so when no translation
             ' is found the caller still gets the code with its arguments in place. The token is
             ' "[" plus the 1-based index with nothing after it, so in "[1]" only "[1" is replaced
@@ -1100,7 +1100,7 @@ Friend Module Localization
 
                         ' The translated text needs its own placeholder pass, because the earlier
                         ' pass only touched the code.
-                        For index As Integer = 0 To args.Length - 1
+                        For index As Integer = args.Length - 1 To 0 Step -1
                             result = result.Replace("[" & (index + 1), args(index))
                         Next
                     End If
