@@ -1164,7 +1164,7 @@ Friend Module Localization
     Private Function RunNonQuery(sql As String, Optional ByRef errorMessage As String = "") As Integer
         Dim affectedRows As Integer
         Dim command As OdbcCommand = Nothing
-        Dim closeConnection As Boolean = False
+        Dim closeConnection As Boolean = True
         Dim connection As OdbcConnection = Nothing
 
         Try
