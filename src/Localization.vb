@@ -46,7 +46,7 @@ Friend Module Localization
     ''' Starts as Language0, which GetCurrentLanguageName reports as "English" until LanguageCode
     ''' finds a match.
     ''' </summary>
-    Dim activeLanguage As Language = 0
+    Dim activeLanguage As Language = Language.Language0
 
     ''' <summary>
     ''' Nothing until LoadDataSet succeeds, and Nothing again after ResetDataSet. While it is
